@@ -66,6 +66,10 @@ Partial Class MainForm
     Me.ModList.Font = Nothing
     Me.ModList.Name = "ModList"
     Me.ModList.Nodes.AddRange(New System.Windows.Forms.TreeNode() {CType(resources.GetObject("ModList.Nodes"),System.Windows.Forms.TreeNode), CType(resources.GetObject("ModList.Nodes1"),System.Windows.Forms.TreeNode)})
+    ' Mono drops a TreeNode's Name when it reads it from the resources, and MainForm.vb finds the two
+    ' root nodes by these names.
+    Me.ModList.Nodes(0).Name = "NormalMods"
+    Me.ModList.Nodes(1).Name = "PermanentMods"
     '
     'LoadMods
     '
