@@ -23,4 +23,21 @@ Public Class SchemeTests
             Assert.False(scheme.IsValid(loader), code)
         Next
     End Sub
+
+    <Fact>
+    Sub SavedSchemesLoadBackAndRemovedOnesStayGone()
+        Dim file As String = Path.Combine(Home, "schemes.dat")
+        Dim saved As New Schemes
+        For Each name As String In {"A", "B"}
+            Dim scheme As New Scheme With {.Name = name}
+            scheme.FromStringCode(If(name = "A", "1-2", "3"))
+            saved.schemes.Add(scheme)
+        Next
+        saved.Save(file)
+        saved.schemes.RemoveAt(0)
+        saved.Save(file)
+        Dim loaded As New Schemes
+        loaded.Load(file)
+        Assert.Equal("B:3", String.Join(",", loaded.schemes.ToArray.Select(Function(s As Scheme) s.Name & ":" & s.GetStringCode())))
+    End Sub
 End Class

@@ -5,6 +5,30 @@
 Module TestMods
     Public ReadOnly Home As String = Application.StartupPath
 
+    Public ReadOnly Game As String = Path.Combine(Home, "game")
+
+    ' Clears what the program keeps beside itself and lays a fresh stand-in game, Data\a.txt holding
+    ' the lines one to four, registered as the install folder.
+    Sub Reset(ParamArray mods() As ModFile)
+        For Each folder As String In {"Mods", "Backups", "game"}
+            If Directory.Exists(Path.Combine(Home, folder)) Then Directory.Delete(Path.Combine(Home, folder), True)
+        Next
+        For Each file As String In {"InstalledMods.dat", "schemes.dat"}
+            IO.File.Delete(Path.Combine(Home, file))
+        Next
+        Directory.CreateDirectory(Path.Combine(Game, "Data"))
+        IO.File.WriteAllLines(Path.Combine(Game, "Data", "a.txt"), {"one", "two", "three", "four"})
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\CODEMASTERS\Worms 4 Mayhem").SetValue("InstallDir", Game)
+        Directory.CreateDirectory(Path.Combine(Home, "Mods"))
+        For Each m As ModFile In mods
+            m.Save(Path.Combine(Home, "Mods", "mod" & m.ID & ".w4m"))
+        Next
+    End Sub
+
+    Function GameLines(file As String) As String()
+        Return IO.File.ReadAllLines(Path.Combine(Game, file))
+    End Function
+
     Function Lines(file As String, start As Integer, [end] As Integer, method As TextLinesMethods, text As String) As TextLinesModlet
         Return New TextLinesModlet With {.FileName = file, .StartLine = start, .EndLine = [end], .Method = method, .Text = text}
     End Function
