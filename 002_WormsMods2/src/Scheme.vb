@@ -49,7 +49,7 @@ Public Class Schemes
         For i As Integer = 0 To schemesNode.ChildNodes.Count - 1 Step +1
             Dim schemeNode As Xml.XmlNode = schemesNode.ChildNodes(i)
             onlineSchemes(i) = New OnlineScheme
-            onlineSchemes(i).SchemeID = CLng(schemeNode.Attributes.Item("id").Value)
+            onlineSchemes(i).SchemeID = CLng(schemeNode.Attributes("id").Value)
             onlineSchemes(i).UserIP = schemeNode.Item("UserIP").InnerText
             onlineSchemes(i).Name = schemeNode.Item("Name").InnerText
             onlineSchemes(i).FromStringCode(schemeNode.Item("Code").InnerText)

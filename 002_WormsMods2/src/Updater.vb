@@ -41,7 +41,7 @@ Public Class Updater
         updatesXml.Save(UpdatesFolder & "updatelist.xml")
         Dim FilesCount As Integer = 0, FilesDownloaded As Integer = 0
         For Each ModInf As Xml.XmlNode In modsXml.DocumentElement.Item("ModList").ChildNodes
-            If CUInt(ModInf.Attributes.Item("id").Value) = 0 Then Continue For
+            If CUInt(ModInf.Attributes("id").Value) = 0 Then Continue For
             FilesCount += 1
         Next
         For Each UpdateInf As Xml.XmlNode In updatesXml.DocumentElement.Item("Files").ChildNodes
@@ -53,7 +53,7 @@ Public Class Updater
         Try
             For Each ModInf As Xml.XmlNode In modsXml.DocumentElement.Item("ModList").ChildNodes
                 fn = ModInf.Item("Filename").InnerText
-                If CUInt(ModInf.Attributes.Item("id").Value) = 0 Then Continue For
+                If CUInt(ModInf.Attributes("id").Value) = 0 Then Continue For
                 Try
                     My.Computer.Network.DownloadFile(Host.ModsHost & ModsRoot & fn, UpdatesFolder & "Mods\" & fn)
                 Catch ex As Net.WebException
