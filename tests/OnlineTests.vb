@@ -57,10 +57,10 @@ Public Class OnlineTests
         Reset()
         HostFixture.ResetHost()
         Upload(NewMod(5, False), "five")
-        Dim uploaded As ModFile = Upload(NewMod(0, False), "fresh")
+        Dim uploaded As ModFile = Upload(NewMod(0, False), "Fresh Title")
         Assert.Equal({6UI, 2L}, New Object() {uploaded.ID, uploaded.RevisionNumber})
-        Assert.Equal(IO.File.ReadAllBytes(Path.Combine(Home, "fresh.w4m")), IO.File.ReadAllBytes(Path.Combine(Home, "fresh.dat")))
-        Assert.Equal(IO.File.ReadAllBytes(Path.Combine(Home, "fresh.w4m")), New Net.WebClient().DownloadData(Host.ModsHost & "mods/fresh.dat"))
+        Assert.Equal(IO.File.ReadAllBytes(Path.Combine(Home, "Fresh Title.w4m")), IO.File.ReadAllBytes(Path.Combine(Home, "Fresh Title.dat")))
+        Assert.Equal(IO.File.ReadAllBytes(Path.Combine(Home, "Fresh Title.w4m")), New Net.WebClient().DownloadData(Host.ModsHost & "mods/Fresh Title.dat"))
         Assert.Equal(2L, Updater.ModsRevision)
     End Sub
 

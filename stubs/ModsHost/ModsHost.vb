@@ -18,11 +18,17 @@ Module ModsHostServer
             Dim context As HttpListenerContext = listener.GetContext()
             Try
                 Handle(context)
+                context.Response.Close()
             Catch ex As Exception
                 Console.Error.WriteLine(ex)
-                context.Response.StatusCode = 500
+                ' A client that left mid-reply can't be told 500 once the headers are out: drop the connection.
+                Try
+                    context.Response.StatusCode = 500
+                    context.Response.Close()
+                Catch
+                    context.Response.Abort()
+                End Try
             End Try
-            context.Response.Close()
         End While
     End Sub
 
@@ -37,7 +43,8 @@ Module ModsHostServer
                 context.Response.ContentType = "text/xml"
                 reply.Save(context.Response.OutputStream)
             End If
-        ElseIf parts.Length = 2 AndAlso (parts(0) = "mods" Or parts(0) = "updates") AndAlso parts(1) = Path.GetFileName(Uri.UnescapeDataString(parts(1))) Then
+        ElseIf parts.Length = 2 AndAlso (parts(0) = "mods" Or parts(0) = "updates") AndAlso
+                Path.GetDirectoryName(Path.GetFullPath(Path.Combine(Data, parts(0), Uri.UnescapeDataString(parts(1))))) = Path.Combine(Data, parts(0)) Then
             Dim file As String = Path.Combine(Data, parts(0), Uri.UnescapeDataString(parts(1)))
             If request.HttpMethod = "POST" Or request.HttpMethod = "PUT" Then
                 IO.File.WriteAllBytes(file, Uploaded(request))
