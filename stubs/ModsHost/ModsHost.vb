@@ -35,6 +35,7 @@ Module ModsHostServer
     Private Sub Handle(context As HttpListenerContext)
         Dim request As HttpListenerRequest = context.Request
         Dim parts() As String = request.Url.AbsolutePath.Trim("/"c).Split("/"c)
+        Dim file As String = If(parts.Length = 2 AndAlso (parts(0) = "mods" Or parts(0) = "updates"), Path.GetFullPath(Path.Combine(Data, parts(0), Uri.UnescapeDataString(parts(1)))), Nothing)
         If parts.Length = 2 AndAlso parts(0) = "scripts" Then
             Dim reply As XmlDocument = Answer(request.QueryString, request.RemoteEndPoint.Address.ToString())
             If reply Is Nothing Then
@@ -43,9 +44,7 @@ Module ModsHostServer
                 context.Response.ContentType = "text/xml"
                 reply.Save(context.Response.OutputStream)
             End If
-        ElseIf parts.Length = 2 AndAlso (parts(0) = "mods" Or parts(0) = "updates") AndAlso
-                Path.GetDirectoryName(Path.GetFullPath(Path.Combine(Data, parts(0), Uri.UnescapeDataString(parts(1))))) = Path.Combine(Data, parts(0)) Then
-            Dim file As String = Path.Combine(Data, parts(0), Uri.UnescapeDataString(parts(1)))
+        ElseIf file IsNot Nothing AndAlso Path.GetDirectoryName(file) = Path.Combine(Data, parts(0)) Then
             If request.HttpMethod = "POST" Or request.HttpMethod = "PUT" Then
                 IO.File.WriteAllBytes(file, Uploaded(request))
             ElseIf IO.File.Exists(file) Then
