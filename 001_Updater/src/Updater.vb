@@ -9,15 +9,18 @@ Module Updater
             pid = My.Application.CommandLineArgs.Item(0)
         End If
 
-        ' GetProcessById throws ArgumentException when no such process is running, so the update
-        ' goes ahead at once.
-        Try
-            With Process.GetProcessById(pid)
-                .CloseMainWindow()
-                .WaitForExit()
-            End With
-        Catch ex As ArgumentException
-        End Try
+        ' Without an id there is no program to wait for (id 0 is the system's idle process), and
+        ' GetProcessById throws ArgumentException when no such process is running, so in both cases
+        ' the update goes ahead at once.
+        If pid <> 0 Then
+            Try
+                With Process.GetProcessById(pid)
+                    .CloseMainWindow()
+                    .WaitForExit()
+                End With
+            Catch ex As ArgumentException
+            End Try
+        End If
 
         ApplyUpdates()
         ' This runs whether or not the updates were applied.
