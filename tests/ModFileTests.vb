@@ -1,5 +1,5 @@
 Public Class ModFileTests
-    ' Each test has a file of its own: Load leaves a refused file open.
+    ' Each test has a file of its own.
     Private Shared Function Target(name As String) As String
         Return Path.Combine(Home, name & ".w4m")
     End Function

@@ -105,6 +105,27 @@ Public Class OnlineTests
 
         IO.File.Delete(Path.Combine(HostFixture.Data, "mods", "two.dat"))
         Assert.False(Updater.DownloadUpdates(loader, New ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True}))
+
+        ' The window asks before it downloads, then tells of the failure; each box is answered Yes.
+        Dim answered As New List(Of Form)
+        Using form As New MainForm, answer As New Timer With {.Interval = 100}
+            AddHandler answer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot form AndAlso Not answered.Contains(f)).ToArray
+                                            answered.Add(box)
+                                            box.DialogResult = DialogResult.Yes
+                                        Next
+                                    End Sub
+            answer.Start()
+            form.Show()
+            Dim deadline As Date = Now.AddSeconds(20)
+            Do While answered.Count < 2 AndAlso Now < deadline
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Assert.Equal(2, answered.Count)
+            Assert.True(form.Controls("LoadMods").Enabled)
+            Assert.False(form.Controls("Progress").Visible)
+        End Using
     End Sub
 
     <Fact>

@@ -7,8 +7,8 @@ Module TestMods
 
     Public ReadOnly Game As String = Path.Combine(Home, "game")
 
-    ' Clears what the program keeps beside itself and lays a fresh stand-in game, Data\a.txt holding
-    ' the lines one to four, registered as the install folder.
+    ' Clears what the program keeps beside itself, points host.dat where no host listens, and lays a
+    ' fresh stand-in game, Data\a.txt holding the lines one to four, registered as the install folder.
     Sub Reset(ParamArray mods() As ModFile)
         For Each folder As String In {"Mods", "Backups", "game"}
             If Directory.Exists(Path.Combine(Home, folder)) Then Directory.Delete(Path.Combine(Home, folder), True)
@@ -16,6 +16,7 @@ Module TestMods
         For Each file As String In {"InstalledMods.dat", "schemes.dat"}
             IO.File.Delete(Path.Combine(Home, file))
         Next
+        HostFixture.HostUp(False)
         Directory.CreateDirectory(Path.Combine(Game, "Data"))
         IO.File.WriteAllLines(Path.Combine(Game, "Data", "a.txt"), {"one", "two", "three", "four"})
         Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\CODEMASTERS\Worms 4 Mayhem").SetValue("InstallDir", Game)

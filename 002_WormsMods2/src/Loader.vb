@@ -20,6 +20,7 @@ Public Class Loader
         If My.Computer.FileSystem.FileExists(Application.StartupPath & "\loader.dat") Then
             Dim reader As New BinaryReader(File.OpenRead(Application.StartupPath & "\loader.dat"))
             AppVersion = reader.ReadInt64
+            reader.Close()
         End If
     End Sub
 

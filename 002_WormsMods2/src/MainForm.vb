@@ -111,9 +111,11 @@ Public Class MainForm
             ' checked mod may conflict with the same id. Every id still in CurrentScheme.ModIds
             ' and InstalledMods puts its conflicts back.
             loader.LockedMods.Clear()
-            For Each categroy_node As TreeNode In mods_list.Nodes
-                For Each node As TreeNode In categroy_node.Nodes
-                    node.ForeColor = mods_list.ForeColor
+            For Each root_node As TreeNode In ModList.Nodes
+                For Each categroy_node As TreeNode In root_node.Nodes
+                    For Each node As TreeNode In categroy_node.Nodes
+                        node.ForeColor = mods_list.ForeColor
+                    Next
                 Next
             Next
 
@@ -367,6 +369,8 @@ Public Class MainForm
     Private Sub Downloader_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Downloader.RunWorkerCompleted
         If e.Result = False Then
             MsgBox(My.Resources.DownloadError)
+            Progress.Visible = False
+            LoadMods.Enabled = True
             Return
         End If
 

@@ -16,6 +16,7 @@ Public Class ModFile
     Public ReadOnly Property PreviewImage() As Object
         Get
             If ImageStream.Length = 0 Then Return Nothing
+            ImageStream.Position = 0
             Return System.Drawing.Image.FromStream(ImageStream)
         End Get
     End Property
@@ -162,12 +163,14 @@ Public Class ModFile
                         ' Anymore return false
                         If modlet Is Nothing Then
                             reader.Close()
+                            FileReader.Close()
                             Return False
                         End If
 
                         ' Call for the modlet to deserialize its data
                         If Not modlet.FromStream(.BaseStream) Then
                             reader.Close()
+                            FileReader.Close()
                             Return False
                         End If
 
@@ -177,6 +180,7 @@ Public Class ModFile
                     Next
                 End With
             Case Else
+                FileReader.Close()
                 Return False
                 '/////////////////////////////////////////////////////////////
                 'newer file versions here:
@@ -219,6 +223,7 @@ Public Class ModFile
 
                 If ModletStream Is Nothing Then
                     Writer.Close()
+                    FileWriter.Close()
                     Return False
                 End If
 

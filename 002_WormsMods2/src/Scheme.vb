@@ -8,7 +8,11 @@ Public Class Schemes
         Dim br As New IO.BinaryReader(IO.File.OpenRead(FileName))
         Dim schemeCode As String
         Dim schemeName As String
-        Dim version As Integer = br.ReadInt32()
+        Dim version As Integer
+        Try
+            version = br.ReadInt32()
+        Catch ex As IO.EndOfStreamException
+        End Try
         If version <> CurrentVersion Then
             br.Close()
             Return
@@ -35,6 +39,7 @@ Public Class Schemes
             bw.Write(item.GetStringCode())
         Next
         bw.Close()
+        Return True
     End Function
     Public Shared Function GetOnlineSchemes() As Scheme()
         Dim xmlDoc As Xml.XmlDocument = Host.GetWebXml(Host.ModsHost & "scripts/modloader2.php?query=getschemes")
