@@ -1,11 +1,4 @@
 Public Class MainFormTests
-    ' Opens the main window over the mods that Reset wrote, as the program starts it.
-    Private Shared Function Opened() As MainForm
-        Dim form As New MainForm
-        form.Show()
-        Return form
-    End Function
-
     Private Shared Function Find(form As MainForm, key As String) As TreeNode
         Return CType(form.Controls("ModList"), TreeView).Nodes.Find(key, True)(0)
     End Function

@@ -108,15 +108,15 @@ Public Class OnlineTests
 
         ' The window asks before it downloads, then tells of the failure; each box is answered Yes.
         Dim answered As New List(Of Form)
-        Using form As New MainForm, answer As New Timer With {.Interval = 100}
+        Using answer As New Timer With {.Interval = 100}
             AddHandler answer.Tick, Sub()
-                                        For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot form AndAlso Not answered.Contains(f)).ToArray
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) TypeOf f IsNot MainForm AndAlso Not answered.Contains(f)).ToArray
                                             answered.Add(box)
                                             box.DialogResult = DialogResult.Yes
                                         Next
                                     End Sub
             answer.Start()
-            form.Show()
+            Dim form As MainForm = Opened()
             Dim deadline As Date = Now.AddSeconds(20)
             Do While answered.Count < 2 AndAlso Now < deadline
                 Application.DoEvents()
@@ -125,6 +125,7 @@ Public Class OnlineTests
             Assert.Equal(2, answered.Count)
             Assert.True(form.Controls("LoadMods").Enabled)
             Assert.False(form.Controls("Progress").Visible)
+            form.Dispose()
         End Using
     End Sub
 
@@ -135,8 +136,7 @@ Public Class OnlineTests
         Dim posted As New Scheme With {.Name = "Shared"}
         posted.FromStringCode("2")
         Assert.True(Schemes.PostScheme(posted))
-        Using form As New MainForm, dialog As New OnlineSchemeForm
-            form.Show()
+        Using form As MainForm = Opened(), dialog As New OnlineSchemeForm
             dialog.Owner = form
             dialog.Show()
             Dim list As ListBox = dialog.Controls("SchemeList")

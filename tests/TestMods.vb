@@ -26,6 +26,18 @@ Module TestMods
         Next
     End Sub
 
+    ' Opens the main window over the mods that Reset wrote, as the program starts it, and waits until
+    ' its update check has been answered, so that no later test meets that answer.
+    Function Opened() As MainForm
+        Dim form As New MainForm
+        form.Show()
+        Dim check As ComponentModel.BackgroundWorker = GetType(MainForm).GetField("_CheckUpdates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)
+        Do While check.IsBusy
+            Application.DoEvents()
+        Loop
+        Return form
+    End Function
+
     Function GameLines(file As String) As String()
         Return IO.File.ReadAllLines(Path.Combine(Game, file))
     End Function
