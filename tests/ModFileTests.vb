@@ -43,10 +43,12 @@ Public Class ModFileTests
     End Sub
 
     <Fact>
-    Sub RefusesAnUnknownModletTypeOrFileVersion()
+    Sub RefusesAnUnknownModletTypeOrFileVersionOrAnEmptyFile()
         WriteVersion1(Target("badmodlet"), 9)
         Assert.False(New ModFile().Load(Target("badmodlet")))
         IO.File.WriteAllBytes(Target("version3"), {3, 0, 0, 0, 0, 0})
         Assert.False(New ModFile().Load(Target("version3")))
+        IO.File.WriteAllBytes(Target("empty"), {})
+        Assert.False(New ModFile().Load(Target("empty")))
     End Sub
 End Class

@@ -68,7 +68,11 @@ Public Class ModFile
         Dim FileStream As New IO.FileStream(FileName, IO.FileMode.Open)
         Dim FileReader As New IO.BinaryReader(FileStream)
 
-        Dim version As Integer = FileReader.ReadInt32
+        Dim version As Integer
+        Try
+            version = FileReader.ReadInt32
+        Catch ex As IO.EndOfStreamException
+        End Try
 
         Select Case version
             Case 1
