@@ -116,16 +116,16 @@ Public Class OnlineTests
                                         Next
                                     End Sub
             answer.Start()
-            Dim form As MainForm = Opened()
-            Dim deadline As Date = Now.AddSeconds(20)
-            Do While answered.Count < 2 AndAlso Now < deadline
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
-            Assert.Equal(2, answered.Count)
-            Assert.True(form.Controls("LoadMods").Enabled)
-            Assert.False(form.Controls("Progress").Visible)
-            form.Dispose()
+            Using form As MainForm = Opened()
+                Dim deadline As Date = Now.AddSeconds(20)
+                Do While answered.Count < 2 AndAlso Now < deadline
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+                Assert.Equal(2, answered.Count)
+                Assert.True(form.Controls("LoadMods").Enabled)
+                Assert.False(form.Controls("Progress").Visible)
+            End Using
         End Using
     End Sub
 
