@@ -63,16 +63,16 @@ Public Class GameFiles
     End Sub
 
     Public Sub AddFile(ByVal stream As Stream, ByVal FileName As String) 'do not use for backing up files, use BackupFile() instead
-        Dim _file As IO.FileStream = IO.File.Create(PathInside(GetWormsDir(), FileName))
+        Dim output As IO.FileStream = IO.File.Create(PathInside(GetWormsDir(), FileName))
         stream.Position = 0
         While True
             Dim n As Integer = stream.ReadByte
             If n = -1 Then
                 Exit While
             End If
-            _file.WriteByte(CType(n, Byte))
+            output.WriteByte(CType(n, Byte))
         End While
-        _file.Close()
+        output.Close()
     End Sub
 
     Public Sub ReplaceFile(ByVal stream As Stream, ByVal FileName As String)
@@ -129,10 +129,9 @@ Public Class GameFiles
         Dim BackupDir As String = Application.StartupPath & "\Backups"
         If Not My.Computer.FileSystem.DirectoryExists(BackupDir) Then Exit Sub
         For Each backupPath As String In My.Computer.FileSystem.GetFiles(BackupDir, FileIO.SearchOption.SearchAllSubDirectories, "*.*")
-            Dim FileName As String = backupPath
             ' Strips the backup folder and its separator, so "...\Backups\Data\a.txt" becomes
             ' "Data\a.txt" and subfolders are kept.
-            FileName = FileName.Remove(0, BackupDir.Length + 1)
+            Dim FileName As String = backupPath.Remove(0, BackupDir.Length + 1)
             My.Computer.FileSystem.CopyFile(backupPath, GetWormsDir() & FileName, True)
             ' Deleting the backup lets the next BackupFile copy the now-restored original again.
             My.Computer.FileSystem.DeleteFile(backupPath)

@@ -27,8 +27,8 @@ Public Class Host
             Dim request As System.Net.WebRequest = Net.WebRequest.Create(url)
             request.Headers.Add("Application", "ModLoader2")
             Dim response As System.Net.WebResponse = request.GetResponse
-            Dim ResponseStream As New StreamReader(response.GetResponseStream)
-            Dim text As String = ResponseStream.ReadToEnd
+            Dim reader As New StreamReader(response.GetResponseStream)
+            Dim text As String = reader.ReadToEnd
             response.Close()
             Return text
         Catch e As System.Net.WebException

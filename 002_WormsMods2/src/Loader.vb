@@ -35,9 +35,8 @@ Public Class Loader
         ' Only the top level of modDir is scanned. translation.xml is optional, and without it
         ' Translate gets Nothing.
         For Each modPath As String In My.Computer.FileSystem.GetFiles(modDir, FileIO.SearchOption.SearchTopLevelOnly, "*.w4m")
-            Dim file_name As String = modPath
             Dim mod_file As New ModFile
-            If (mod_file.Load(file_name)) Then
+            If (mod_file.Load(modPath)) Then
                 ' Mods with ID 0 are skipped. When two files share an ID, the first one found
                 ' wins.
                 If Not mod_file.ID = 0 And FindMod(mod_file.ID) Is Nothing Then

@@ -8,8 +8,8 @@ Public Class MainForm
         ' CheckUpdates_RunWorkerCompleted.
         CheckUpdates.RunWorkerAsync()
 
-        If (My.Computer.FileSystem.DirectoryExists(Application.StartupPath & "\" & "Mods")) Then
-            loader.OpenMods(Application.StartupPath & "\" & "Mods")
+        If (My.Computer.FileSystem.DirectoryExists(Application.StartupPath & "\Mods")) Then
+            loader.OpenMods(Application.StartupPath & "\Mods")
         End If
         loader.LoadInstalledModsList()
 
@@ -112,8 +112,8 @@ Public Class MainForm
             ' and InstalledMods puts its conflicts back.
             loader.LockedMods.Clear()
             For Each root_node As TreeNode In ModList.Nodes
-                For Each categroy_node As TreeNode In root_node.Nodes
-                    For Each node As TreeNode In categroy_node.Nodes
+                For Each category_node As TreeNode In root_node.Nodes
+                    For Each node As TreeNode In category_node.Nodes
                         node.ForeColor = mods_list.ForeColor
                     Next
                 Next
@@ -378,7 +378,7 @@ Public Class MainForm
 
         Dim ProcId As Int32 = Process.GetCurrentProcess().Id
         ' Updater.exe gets this process's id as its only argument.
-        Dim Thread As Int32 = Shell(Application.StartupPath & "\Updater.exe " & ProcId.ToString(), AppWinStyle.NormalFocus)
+        Shell(Application.StartupPath & "\Updater.exe " & ProcId.ToString(), AppWinStyle.NormalFocus)
     End Sub
 
     Private Sub CheckUpdates_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles CheckUpdates.DoWork

@@ -266,12 +266,12 @@ Public Class ModFile
     End Function
 
     Public Function GetConflictiveMods(ByVal loader As Loader) As ArrayList
-        Dim LoadedMods As New ArrayList
+        Dim ConflictiveMods As New ArrayList
 
         For Each m As ModFile In loader.Mods
-            If m.ID <> Me.ID AndAlso Conflicts(m) Then LoadedMods.Add(m.ID)
+            If m.ID <> Me.ID AndAlso Conflicts(m) Then ConflictiveMods.Add(m.ID)
         Next
-        Return LoadedMods
+        Return ConflictiveMods
     End Function
 
     Public Function Apply(ByVal gFiles As GameFiles) As Boolean

@@ -1,6 +1,6 @@
 Public Class Schemes
     Public schemes As New ArrayList
-    Public Const CurrentVersion As Integer = &H1
+    Public Const CurrentVersion As Integer = 1
     Public Sub Load(ByVal FileName As String)
         If Not My.Computer.FileSystem.FileExists(FileName) Then
             Return
@@ -51,7 +51,7 @@ Public Class Schemes
             Return Nothing
         End If
         Dim onlineSchemes(schemesNode.ChildNodes.Count - 1) As OnlineScheme
-        For i As Integer = 0 To schemesNode.ChildNodes.Count - 1 Step +1
+        For i As Integer = 0 To schemesNode.ChildNodes.Count - 1
             Dim schemeNode As Xml.XmlNode = schemesNode.ChildNodes(i)
             onlineSchemes(i) = New OnlineScheme
             onlineSchemes(i).SchemeID = CLng(schemeNode.Attributes("id").Value)
@@ -90,8 +90,8 @@ Public Class Scheme
     End Function
     Public Function GetStringCode() As String
         Dim res As String = ""
-        For i As Integer = 0 To ModIds.Count - 1 Step +1
-            Dim hxid As UInteger = CUInt(ModIds(i)) : res = res & hxid.ToString("X")
+        For i As Integer = 0 To ModIds.Count - 1
+            res = res & CUInt(ModIds(i)).ToString("X")
             If i < (ModIds.Count - 1) Then
                 res = res & "-"
             End If
@@ -114,7 +114,7 @@ Public Class Scheme
             mids.Add(mid, 0)
         Next
 
-        For i As Integer = 0 To mfs.Count - 2 Step +1
+        For i As Integer = 0 To mfs.Count - 2
             For j As Integer = i + 1 To mfs.Count - 1
                 Dim firstMod As ModFile = DirectCast(mfs(i), ModFile), secondMod As ModFile = DirectCast(mfs(j), ModFile)
                 If firstMod.Conflicts(secondMod) = True Then _

@@ -84,12 +84,10 @@ Public Class Updater
         Return True
     End Function
     Private Shared Function GetAppUpdateList(ByVal appVersion As Long) As Xml.XmlDocument
-        Dim xmlDoc As Xml.XmlDocument = Host.GetWebXml(Host.ModsHost & "scripts/modloader2.php?query=updatelist&lastversion=" & appVersion.ToString)
-        Return xmlDoc
+        Return Host.GetWebXml(Host.ModsHost & "scripts/modloader2.php?query=updatelist&lastversion=" & appVersion.ToString)
     End Function
     Private Shared Function GetModsList(ByVal lastRevision As Long) As Xml.XmlDocument
-        Dim xmlDoc As Xml.XmlDocument = Host.GetWebXml(Host.ModsHost & "scripts/modloader2.php?query=modlist&lastrevision=" & lastRevision.ToString)
-        Return xmlDoc
+        Return Host.GetWebXml(Host.ModsHost & "scripts/modloader2.php?query=modlist&lastrevision=" & lastRevision.ToString)
     End Function
     Public Shared Function UploadMod(ByVal FileName As String, ByVal LocalCopyDir As String, ByVal ftpHost As String, ByVal ftpUser As String, ByVal ftpPwd As String) As Boolean
         Dim mf As New ModFile
